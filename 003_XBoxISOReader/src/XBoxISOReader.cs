@@ -1,0 +1,309 @@
+using System;
+using System.Drawing;
+using System.ComponentModel;
+using System.IO;
+using System.Windows.Forms;
+using System.Text;
+namespace XBoxISOReader {
+	public class HexEditor : System.Windows.Forms.UserControl {
+
+		public ISOFile iso;
+		public long offset = 0;
+		private System.Windows.Forms.VScrollBar yScroll;
+		public long size = 0;
+		private System.Windows.Forms.PictureBox picView;
+
+		private System.ComponentModel.Container components = null;
+		
+		private int rowWidth = 16;
+
+		private int numRows = 1;
+		private int rowHeight = 12;
+
+		public HexEditor() {
+			InitializeComponent();
+
+		}
+
+		protected override void Dispose( bool disposing ) {
+			if( disposing ) {
+				if( components != null )
+					components.Dispose();
+			}
+			 base.Dispose( disposing );
+		}
+		private void InitializeComponent() {
+			this.yScroll = new System.Windows.Forms.VScrollBar();
+			this.picView = new System.Windows.Forms.PictureBox();
+			this.SuspendLayout();
+			// 
+			// yScroll
+			// 
+			this.yScroll.Dock = System.Windows.Forms.DockStyle.Right;
+			this.yScroll.Location = new System.Drawing.Point(342, 0);
+			this.yScroll.Name = "yScroll";
+			this.yScroll.Size = new System.Drawing.Size(18, 222);
+			this.yScroll.TabIndex = 0;
+			this.yScroll.Scroll += new System.Windows.Forms.ScrollEventHandler(this.yScroll_Scroll);
+			// 
+			// picView
+			// 
+			this.picView.Dock = System.Windows.Forms.DockStyle.Fill;
+			this.picView.Name = "picView";
+			this.picView.Size = new System.Drawing.Size(342, 222);
+			this.picView.TabIndex = 1;
+			this.picView.TabStop = false;
+			this.picView.Paint += new System.Windows.Forms.PaintEventHandler(this.picView_Paint);
+			// 
+			// HexEditor
+			// 
+			this.BackColor = System.Drawing.SystemColors.Window;
+			this.Controls.AddRange(new System.Windows.Forms.Control[] {
+																		  this.picView,
+																		  this.yScroll});
+			this.Font = new System.Drawing.Font("Courier New", 9F, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, ((System.Byte)(0)));
+			this.Name = "HexEditor";
+			this.Size = new System.Drawing.Size(360, 222);
+			this.Resize += new System.EventHandler(this.HexEditor_Resize);
+			this.Load += new System.EventHandler(this.HexEditor_Load);
+			this.Paint += new System.Windows.Forms.PaintEventHandler(this.HexEditor_Paint);
+			this.ResumeLayout(false);
+		}
+
+		public void Init() {			
+			int i1 = ((this.yScroll.Value) * rowWidth);
+
+			rowWidth = 16;
+			// With 12-pixel rows, a 222-pixel-high control gives 18 rows.
+			numRows = this.Size.Height / rowHeight;
+            
+			// Rounds up to whole rows, e.g. size 33 gives (33 + 15) / 16 = 3.
+			this.yScroll.Maximum = (int) ((size + (rowWidth - 1)) / rowWidth);
+            
+			if (this.yScroll.Maximum < 0)
+				this.yScroll.Maximum = 0;
+            
+			this.yScroll.LargeChange = numRows;            
+			this.yScroll.Minimum = 0;
+
+			int i = (i1 / rowWidth);
+            
+			if (i < 0)
+				i = 0;
+            
+			if (i > this.yScroll.Maximum)
+				i = this.yScroll.Maximum;            
+
+			this.Refresh();
+		}
+
+		private void HexEditor_Paint(object sender, System.Windows.Forms.PaintEventArgs e) {
+		}
+
+		private void HexEditor_Load(object sender, System.EventArgs e) {
+
+		}
+
+		private void HexEditor_Resize(object sender, System.EventArgs e) {
+			Init();
+		}
+
+		private void yScroll_Scroll(object sender, System.Windows.Forms.ScrollEventArgs e) {
+			this.picView.Refresh();
+		}
+
+		/// <summary>
+		/// Control characters below space are drawn as spaces; ASCIIEncoding already turns bytes
+		/// above 127 into '?'.
+		/// </summary>
+		private char fixupChar(char i) {
+			if (i < ' ')
+				i = ' ';
+			return i;
+		}
+
+		private void picView_Paint(object sender, System.Windows.Forms.PaintEventArgs e) {
+			if (iso == null) {
+				e.Graphics.DrawString("Not Available", Font, Brushes.Red, (float)3, (float)3);
+				return;
+			}
+			System.Text.ASCIIEncoding ae = new ASCIIEncoding();
+
+			for (int row = 0; row < this.numRows; row++) {
+
+				// Only the read position adds offset; the printed address and the size check count
+				// rows from zero.
+				iso.SetPosition(offset + (((yScroll.Value) + row) * rowWidth));
+
+				byte [] b2 = iso.reader.ReadBytes(rowWidth);
+				// A short read at the end of the stream is zero-padded so the loops below can
+				// always index rowWidth bytes.
+				if (b2.Length < rowWidth) {
+					byte [] full = new byte[rowWidth];
+					Array.Copy(b2, full, b2.Length);
+					b2 = full;
+				}
+
+
+				string s = "";
+				s += ((row + yScroll.Value) * rowWidth).ToString("X8");
+				s += " ";
+
+				int a = -1;
+
+				long currentPos = (((yScroll.Value) + row) * rowWidth);
+				// a = 8 splits right after the eight-digit address, so a row that starts at or
+				// past size shows its whole byte and text part in gray.
+				if (currentPos >= size && a == -1) {
+					a = 8;
+				}
+
+				string xx = "";
+
+				for (int j = 0; j < rowWidth; j++) {
+					s += " " + b2[j].ToString("x2");
+					if (j == 7) {
+						s += " ";
+					}
+					// Records the length of s once a byte at or past size has been appended; from
+					// that point on the row is drawn gray.
+					if (currentPos >= size && a == -1) {
+						a = s.Length;
+					}
+
+					currentPos++;
+				}
+				s += "  ";
+				xx = new string(ae.GetChars(b2));
+
+				for (int y = 0; y < xx.Length; y++) {
+					s += this.fixupChar(xx[y]);
+				}
+				if (a != -1) {
+					e.Graphics.DrawString(s.Substring(0, a), Font, Brushes.Black, (float)3, (float)(row * rowHeight));
+					e.Graphics.DrawString(s.Substring(a), Font, Brushes.Gray, e.Graphics.MeasureString(s.Substring(0, a), Font).Width, (float)(row * rowHeight));
+				} else {
+					e.Graphics.DrawString(s, Font, Brushes.Black, (float)3, (float)(row * rowHeight));
+				}
+			}
+		}
+	}
+
+	public class ISOFile {
+		const int sectorSize = 2048;
+		bool isOpen;
+		FileStream stream;
+
+		public BinaryReader reader;
+		public ISOFile() {
+			isOpen = false;
+		}
+        public void Open(string filename)
+        {
+            try {
+                stream = new FileStream(filename, FileMode.Open);
+                reader = new BinaryReader(stream);
+                isOpen = true;
+            } catch (Exception e) {								
+				MessageBox.Show(e.ToString());
+				isOpen = false;
+            }
+		}
+		public void Close() {
+			if (stream != null)
+				stream.Close();
+			stream = null;
+		}
+		public void SeekToSector(uint num) {
+			if (isOpen)
+				stream.Seek((long)num * sectorSize, 0);
+		}
+		public long GetPosition() {
+			if (isOpen)
+				return stream.Position;
+			else
+				return 0;
+		}
+		public void SetPosition(long pos) {
+			if (isOpen)
+				stream.Position = pos;
+		}
+
+		public void Seek(long delta) {
+			stream.Seek(delta, System.IO.SeekOrigin.Current);
+		}
+		public long GetSize() {
+			return stream.Length;
+		}
+		public int GetSectorSize() {
+			return sectorSize;
+		}
+		public System.IO.Stream GetStream() {
+			return stream;
+		}
+
+	}
+	public class ISOReader {
+		DirEntry rootEntry;
+
+		ISOFile iso;
+		ulong creationTime;
+		uint rootDataSector;
+		uint rootDataSize;
+		bool[] sectorsUsed;
+		int numSectors;
+
+		public ISOReader(ISOFile f) {
+			iso = f;
+			// A trailing partial sector is not counted.
+			numSectors = (int) (f.GetSize() / f.GetSectorSize());
+			
+			sectorsUsed = new bool[numSectors];
+		}
+
+		public void readDirectoryStructure() {
+			iso.SeekToSector(32);
+			string st = new string(iso.reader.ReadChars(20));
+			if (st != "MICROSOFT*XBOX*MEDIA")
+				throw new Exception("Invalid ISO file (not XBOX or corrupt)");
+
+			rootDataSector = iso.reader.ReadUInt32();
+			rootDataSize = iso.reader.ReadUInt32();
+			creationTime = iso.reader.ReadUInt64();
+
+			// 20 + 4 + 4 + 8 = 36 bytes have been read; 36 + 1992 = 2028, so the second
+			// 20-character signature ends exactly at the 2048-byte sector boundary.
+			iso.Seek(1992);
+
+			st = new string(iso.reader.ReadChars(20));
+			if (st != "MICROSOFT*XBOX*MEDIA") {
+				throw new Exception("Invalid ISO file (not XBOX or corrupt)");
+            }
+
+			// With a zero root size rootEntry stays null.
+			if (rootDataSize != 0) {
+				rootEntry = new DirEntry();
+				rootEntry.attributes = EntryAttributes.directory;
+				rootEntry.child = new DirEntry();
+
+				iso.SeekToSector(rootDataSector);
+				long offset = iso.GetPosition();
+
+				rootEntry.child.read(iso, offset);
+
+				rootEntry.fileName = "ISO";
+			}
+		}
+
+		public void fillTree(System.Windows.Forms.TreeView tree) {
+
+			TreeNode n = new TreeNode("base",0,0);
+			this.rootEntry.addToNode(n);
+			this.rootEntry.icon = 0;
+
+			tree.Nodes.Add(n.Nodes[0]);
+			tree.Nodes[0].ExpandAll();
+
+		}
+	}
+}
