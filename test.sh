@@ -4,4 +4,5 @@
 set -e
 cd "$(dirname "$0")"
 ./setup.sh
-MONO_IOMAP=all xvfb-run -a dotnet test all.slnx --no-build
+# One test assembly at a time: at once, they have been seen failing to open the display.
+MONO_IOMAP=all xvfb-run -a dotnet test all.slnx --no-build -m:1
