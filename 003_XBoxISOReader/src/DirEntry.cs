@@ -32,22 +32,26 @@ namespace XBoxISOReader {
 			fileName = Encoding.ASCII.GetString(iso.reader.ReadBytes(nameLength));
 			icon = isDirectory() ? 1 : 2;
 
-			// Subtree offsets count 4-byte units from the start of the table; 0 is none.
-			if (leftOffset != 0) {
-				left = new DirEntry();
-				iso.SetPosition(offset + leftOffset * 4L);
-				left.read(iso, offset);
-			}
-			if (rightOffset != 0) {
-				right = new DirEntry();
-				iso.SetPosition(offset + rightOffset * 4L);
-				right.read(iso, offset);
-			}
+			left = readSubtree(iso, offset, leftOffset);
+			right = readSubtree(iso, offset, rightOffset);
 			if (isDirectory() && size != 0) {
 				child = new DirEntry();
 				iso.SeekToSector(sector);
 				child.read(iso, iso.GetPosition());
 			}
+		}
+
+		/// <summary>
+		/// The entry at subtreeOffset, counted in 4-byte units from the table's start, with all
+		/// below it; null for 0, which is none.
+		/// </summary>
+		static DirEntry readSubtree(ISOFile iso, long offset, ushort subtreeOffset) {
+			if (subtreeOffset == 0)
+				return null;
+			DirEntry entry = new DirEntry();
+			iso.SetPosition(offset + subtreeOffset * 4L);
+			entry.read(iso, offset);
+			return entry;
 		}
 
 		bool isDirectory() {

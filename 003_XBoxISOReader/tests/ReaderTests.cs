@@ -73,10 +73,14 @@ namespace XBoxISOReader.Tests {
 			return node;
 		}
 
-		string[] Listing(string path) {
+		ListViewItem[] Items(string path) {
 			ListView list = new ListView();
 			((DirEntry)Node(path).Tag).listChildren(list);
-			return list.Items.Cast<ListViewItem>().Select(i => string.Join("|", i.SubItems.Cast<ListViewItem.ListViewSubItem>().Select(s => s.Text))).ToArray();
+			return list.Items.Cast<ListViewItem>().ToArray();
+		}
+
+		string[] Listing(string path) {
+			return Items(path).Select(i => string.Join("|", i.SubItems.Cast<ListViewItem.ListViewSubItem>().Select(s => s.Text))).ToArray();
 		}
 
 		[Fact]
@@ -91,9 +95,7 @@ namespace XBoxISOReader.Tests {
 
 		[Fact]
 		public void FileIsExtractedByteForByte() {
-			ListView list = new ListView();
-			((DirEntry)Node("").Tag).listChildren(list);
-			DirEntry aEntry = (DirEntry)list.Items.Cast<ListViewItem>().Single(i => i.Text == "a.bin").Tag;
+			DirEntry aEntry = (DirEntry)Items("").Single(i => i.Text == "a.bin").Tag;
 			aEntry.ExtractTo(iso, Path.Combine(dir, "a.out"));
 			Assert.Equal(aBin, File.ReadAllBytes(Path.Combine(dir, "a.out")));
 
