@@ -26,7 +26,7 @@ Public Class frmMain
     Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancel.Click
         CloseUpdater()
     End Sub
-    Private Sub downloadUpgrade(ByVal tDir As String, ByVal filen As String)
+    Private Function downloadUpgrade(ByVal tDir As String, ByVal filen As String) As Boolean
 
         Dim wrq As System.Net.HttpWebRequest = System.Net.HttpWebRequest.Create(fileserver & filen)
         Dim wrp As System.Net.HttpWebResponse = wrq.GetResponse()
@@ -54,8 +54,9 @@ Public Class frmMain
         fs.Write(bBuffer, 0, iBytesRead)
         bStream.Close()
         fs.Close()
-
-    End Sub
+        ' False when an error was skipped above or fewer bytes came than the server announced.
+        Return Err.Number = 0 And iBytesRead = wrp.ContentLength
+    End Function
     Private Sub cmdUpgrade_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdUpgrade.Click
         Dim craxDir As String
 
@@ -66,7 +67,10 @@ Public Class frmMain
         tDir = tDir & "\Upgrade"
         Dim filn As String = "craxupg" & Replace(availVer, ".", "") & ".rar"
         craxDir = System.IO.Path.GetDirectoryName(executable)
-        downloadUpgrade(tDir, filn)
+        If Not downloadUpgrade(tDir, filn) Then
+            MsgBox("Download of the upgrade failed! Upgrade unsuccessful!", MsgBoxStyle.Critical, "Error")
+            End
+        End If
         ProgressBar1.Value = 0
         lblStatus.Text = "Installing New Version"
         If System.IO.File.Exists(craxDir & "\decomp.exe") Then

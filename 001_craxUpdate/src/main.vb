@@ -70,8 +70,9 @@ Module main
     Public Function getRegKey(ByVal key As String) As String
         Dim RegKey As Microsoft.Win32.RegistryKey
         Try
-            RegKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE").CreateSubKey("TeamCraxtion").CreateSubKey("ISCraxtion40")
+            RegKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\TeamCraxtion\ISCraxtion40")
             getRegKey = RegKey.GetValue(key, "")
+            RegKey.Close()
         Catch
             getRegKey = ""
         End Try

@@ -26,7 +26,10 @@ Public Class UpdaterTests
 
         Assert.Equal("4.1", main.getAvailVer())
         Using frm As New frmMain()
-            GetType(frmMain).GetMethod("downloadUpgrade", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frm, New Object() {upgrade, "craxupg41.rar"})
+            Dim download As Reflection.MethodInfo = GetType(frmMain).GetMethod("downloadUpgrade", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            Assert.Equal(True, download.Invoke(frm, New Object() {upgrade, "craxupg41.rar"}))
+            ' A package that can't be written is a failed download, and is not unpacked.
+            Assert.Equal(False, download.Invoke(frm, New Object() {Path.Combine(folder, "missing"), "craxupg41.rar"}))
         End Using
         Assert.Equal(package, File.ReadAllBytes(Path.Combine(upgrade, "craxupg41.rar")))
 

@@ -12,8 +12,8 @@ Public Class DsBrowseForFolderDialog
 
     ' BROWSEINFO structure definition
     Private Structure BROWSEINFO
-        Public hwndOwner As Integer
-        Public pidlRoot As Integer
+        Public hwndOwner As IntPtr
+        Public pidlRoot As IntPtr
         <System.Runtime.InteropServices.MarshalAs( _
             System.Runtime.InteropServices.UnmanagedType.LPTStr)> _
         Public pszDisplayName As String
@@ -24,7 +24,7 @@ Public Class DsBrowseForFolderDialog
         <System.Runtime.InteropServices.MarshalAs( _
             System.Runtime.InteropServices.UnmanagedType.FunctionPtr)> _
         Public lpfn As BrowseCallbackProc
-        Public lParam As Integer    'Not used by us.
+        Public lParam As IntPtr    'Not used by us.
         Public iImage As Integer    'Not used by us.
     End Structure
 
@@ -32,11 +32,11 @@ Public Class DsBrowseForFolderDialog
 
     ' Browse window
     Private Declare Auto Function SHBrowseForFolder Lib "shell32.dll" ( _
-        ByRef lpbi As BROWSEINFO) As Integer
+        ByRef lpbi As BROWSEINFO) As IntPtr
 
     ' File path
     Private Declare Auto Function SHGetPathFromIDList Lib "shell32.dll" ( _
-        ByVal pidl As Integer, _
+        ByVal pidl As IntPtr, _
         ByVal pszPath As String) As Integer
 
     ' Window manipulations
@@ -46,7 +46,7 @@ Public Class DsBrowseForFolderDialog
 
     ' Memory management
     Private Declare Auto Sub CoTaskMemFree Lib "ole32.dll" ( _
-        ByVal pv As Integer)
+        ByVal pv As IntPtr)
 
     ' Falgs bits used to indicate type of dialog
     Private Enum BrowseForFolderFlags As Integer
@@ -173,8 +173,8 @@ Public Class DsBrowseForFolderDialog
         Try
             ' Initialize the structure passed to dialog
             Dim mBrowseInfo As New BROWSEINFO
-            mBrowseInfo.hwndOwner = hwndOwner.ToInt32
-            mBrowseInfo.pidlRoot = 0
+            mBrowseInfo.hwndOwner = hwndOwner
+            mBrowseInfo.pidlRoot = IntPtr.Zero
             mBrowseInfo.pszDisplayName = New String(Chr(0), m_iMAX_PATH)
             ' Caption goes into lpszTitle, the prompt text inside the dialog. The window's title
             ' bar text comes from Title, applied in HookProc.
@@ -188,10 +188,10 @@ Public Class DsBrowseForFolderDialog
             mBrowseInfo.lpfn = AddressOf HookProc
 
             ' Show the Dialog
-            Dim n As Integer = SHBrowseForFolder(mBrowseInfo)
+            Dim n As IntPtr = SHBrowseForFolder(mBrowseInfo)
 
             ' A zero item-list pointer means the user cancelled, leaving the result at Cancel.
-            If n > 0 Then
+            If n <> IntPtr.Zero Then
                 ' Get the folder name
                 sDirectory = New String(Chr(0), m_iMAX_PATH)
                 ' The path is written into the preallocated 260-character buffer. Only a return

@@ -425,6 +425,9 @@ namespace XBoxISOReader
 		{
 			if (openFileDialog.ShowDialog(this)==DialogResult.OK)
 			{
+				// The image shown so far is closed and cleared first, so that a failed open leaves
+				// none of it behind.
+				menuFileClose_Click(sender, e);
 				try
 				{
 					iso = new ISOFile();
@@ -514,13 +517,10 @@ namespace XBoxISOReader
 			{
 				Shell32.Shell shell = new Shell32.ShellClass();
 				Shell32.Folder selfolder = shell.BrowseForFolder(pControl.Handle.ToInt32(), pMessage, 8, "");
-				Shell32.FolderItems items = selfolder.Items();
-				Shell32.FolderItem result = (Shell32.FolderItem)items.Item(0);
+				// The selected folder's own item gives its path, empty folder or not. A cancelled
+				// dialog throws here, so null means "nothing chosen".
+				Shell32.FolderItem result = ((Shell32.Folder2)selfolder).Self;
 				string foldername = result.Path;
-				// The returned folder's first item is taken and its last path segment cut off,
-				// which leaves the selected folder's own path. An empty folder or a cancelled
-				// dialog throws here or above, so null means "nothing usable chosen".
-				foldername = foldername.Substring(0,foldername.LastIndexOf("\\"));
 				folder = foldername;
 			}
 			catch {} // we don't care

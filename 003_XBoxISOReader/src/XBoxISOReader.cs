@@ -133,7 +133,7 @@ namespace XBoxISOReader {
 
 				// Only the read position adds offset; the printed address and the size check count
 				// rows from zero.
-				iso.SetPosition(offset + (((yScroll.Value) + row) * rowWidth));
+				iso.SetPosition(offset + (((long)(yScroll.Value) + row) * rowWidth));
 
 				byte [] b2 = iso.reader.ReadBytes(rowWidth);
 				// A short read at the end of the stream is zero-padded so the loops below can
@@ -146,12 +146,12 @@ namespace XBoxISOReader {
 
 
 				string s = "";
-				s += ((row + yScroll.Value) * rowWidth).ToString("X8");
+				s += ((row + (long)yScroll.Value) * rowWidth).ToString("X8");
 				s += " ";
 
 				int a = -1;
 
-				long currentPos = (((yScroll.Value) + row) * rowWidth);
+				long currentPos = (((long)(yScroll.Value) + row) * rowWidth);
 				// a = 8 splits right after the eight-digit address, so a row that starts at or
 				// past size shows its whole byte and text part in gray.
 				if (currentPos >= size && a == -1) {
@@ -165,9 +165,9 @@ namespace XBoxISOReader {
 					if (j == 7) {
 						s += " ";
 					}
-					// Records the length of s once a byte at or past size has been appended; from
-					// that point on the row is drawn gray.
-					if (currentPos >= size && a == -1) {
+					// Records the length of s once the last byte before size has been appended, unless
+					// it ends the row; from that point on the row is drawn gray.
+					if (currentPos + 1 >= size && j + 1 < rowWidth && a == -1) {
 						a = s.Length;
 					}
 
@@ -201,7 +201,7 @@ namespace XBoxISOReader {
         public void Open(string filename)
         {
             try {
-                stream = new FileStream(filename, FileMode.Open);
+                stream = new FileStream(filename, FileMode.Open, FileAccess.Read);
                 reader = new BinaryReader(stream);
                 isOpen = true;
             } catch (Exception e) {								
@@ -213,6 +213,7 @@ namespace XBoxISOReader {
 			if (stream != null)
 				stream.Close();
 			stream = null;
+			isOpen = false;
 		}
 		public void SeekToSector(uint num) {
 			if (isOpen)
@@ -280,7 +281,7 @@ namespace XBoxISOReader {
 				throw new Exception("Invalid ISO file (not XBOX or corrupt)");
             }
 
-			// With a zero root size rootEntry stays null.
+			// With a zero root size rootEntry stays null, and fillTree adds nothing.
 			if (rootDataSize != 0) {
 				rootEntry = new DirEntry();
 				rootEntry.attributes = EntryAttributes.directory;
@@ -296,6 +297,8 @@ namespace XBoxISOReader {
 		}
 
 		public void fillTree(System.Windows.Forms.TreeView tree) {
+			if (this.rootEntry == null)
+				return;
 
 			TreeNode n = new TreeNode("base",0,0);
 			this.rootEntry.addToNode(n);

@@ -1,6 +1,8 @@
 using System;
 using System.IO;
 using System.Linq;
+using System.Reflection;
+using System.Drawing;
 using System.Text;
 using System.Windows.Forms;
 using Xunit;
@@ -86,6 +88,8 @@ namespace XBoxISOReader.Tests {
 		[Fact]
 		public void TreeHoldsTheDirectoriesAndListingsTheirEntries() {
 			Assert.Equal("ISO", tree.Nodes[0].Text);
+			// Opened for reading only, so that a read-only image opens too.
+			Assert.False(iso.GetStream().CanWrite);
 			Assert.Equal(new[] {"empty", "sub"}, tree.Nodes[0].Nodes.Cast<TreeNode>().Select(n => n.Text).OrderBy(n => n));
 			Assert.Equal("deeper", Node("sub").Nodes.Cast<TreeNode>().Single().Text);
 			Assert.Equal(new[] {"a.bin|3000|archive", "b.txt|3|archive", "empty|0|directory", "sub|2048|directory"}, Listing("").OrderBy(l => l));
@@ -105,6 +109,15 @@ namespace XBoxISOReader.Tests {
 			viewer.TheFile = aEntry;
 			Assert.Equal(39L * 2048, viewer.offset);
 			Assert.Equal(3000L, viewer.size);
+
+			// Scrolled past 2 GB into a 3 GB file, the 18 rows are read from there.
+			viewer.size = 3L << 30;
+			viewer.Init();
+			((ScrollBar)typeof(HexEditor).GetField("yScroll", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(viewer)).Value = 150000000;
+			using (Bitmap bitmap = new Bitmap(360, 222))
+			using (Graphics graphics = Graphics.FromImage(bitmap))
+				typeof(HexEditor).GetMethod("picView_Paint", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(viewer, new object[] {null, new PaintEventArgs(graphics, new Rectangle(0, 0, 360, 222))});
+			Assert.Equal(39L * 2048 + (150000000L + 17) * 16, iso.GetPosition());
 		}
 
 		[Fact]

@@ -1,8 +1,7 @@
 // Stand-in for the COM automation of the Windows shell (Shell32), which is not on Linux: only
 // what MainWindow.browseForFolder calls. BrowseForFolder lets the user choose a folder with the
-// FolderBrowserDialog of Mono's WinForms; a folder's items carry their paths in the Windows
+// FolderBrowserDialog of Mono's WinForms; a folder's item carries its path in the Windows
 // shell's form, with backslashes (MONO_IOMAP=all lets the program use them).
-using System.IO;
 using System.Windows.Forms;
 
 namespace Shell32 {
@@ -22,29 +21,20 @@ namespace Shell32 {
 		}
 	}
 
-	public class Folder {
+	public interface Folder2 {
+		FolderItem Self { get; }
+	}
+
+	public class Folder : Folder2 {
 		string path;
 
 		public Folder(string path) {
 			this.path = path;
 		}
 
-		public FolderItems Items() {
-			return new FolderItems(Directory.GetFileSystemEntries(path));
-		}
-	}
-
-	public class FolderItems {
-		string[] paths;
-
-		public FolderItems(string[] paths) {
-			this.paths = paths;
-		}
-
-		/// <summary>The item at that index, or null past the end.</summary>
-		public object Item(object index) {
-			int i = (int)index;
-			return i < paths.Length ? new FolderItem(paths[i]) : null;
+		/// <summary>The folder itself as an item.</summary>
+		public FolderItem Self {
+			get { return new FolderItem(path); }
 		}
 	}
 
