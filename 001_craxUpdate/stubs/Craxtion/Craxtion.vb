@@ -7,7 +7,7 @@ Module Craxtion
     Sub Main()
         Dim exe As String = Reflection.Assembly.GetExecutingAssembly().Location
         Dim ver As String = File.ReadAllText(Path.ChangeExtension(exe, ".ver")).Trim()
-        Dim key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE").CreateSubKey("TeamCraxtion").CreateSubKey("ISCraxtion40")
+        Dim key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\TeamCraxtion\ISCraxtion40")
         key.SetValue("installLoc", exe)
         key.SetValue("currVer", ver)
         key.Close()
