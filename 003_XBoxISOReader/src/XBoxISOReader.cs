@@ -71,7 +71,7 @@ namespace XBoxISOReader {
 		}
 
 		public void Init() {			
-			int i1 = ((this.yScroll.Value) * rowWidth);
+			int topByte = ((this.yScroll.Value) * rowWidth);
 
 			rowWidth = 16;
 			// With 12-pixel rows, a 222-pixel-high control gives 18 rows.
@@ -86,13 +86,13 @@ namespace XBoxISOReader {
 			this.yScroll.LargeChange = numRows;            
 			this.yScroll.Minimum = 0;
 
-			int i = (i1 / rowWidth);
+			int topRow = (topByte / rowWidth);
             
-			if (i < 0)
-				i = 0;
+			if (topRow < 0)
+				topRow = 0;
             
-			if (i > this.yScroll.Maximum)
-				i = this.yScroll.Maximum;            
+			if (topRow > this.yScroll.Maximum)
+				topRow = this.yScroll.Maximum;            
 
 			this.Refresh();
 		}
@@ -116,10 +116,10 @@ namespace XBoxISOReader {
 		/// Control characters below space are drawn as spaces; ASCIIEncoding already turns bytes
 		/// above 127 into '?'.
 		/// </summary>
-		private char fixupChar(char i) {
-			if (i < ' ')
-				i = ' ';
-			return i;
+		private char fixupChar(char c) {
+			if (c < ' ')
+				c = ' ';
+			return c;
 		}
 
 		private void picView_Paint(object sender, System.Windows.Forms.PaintEventArgs e) {
@@ -135,13 +135,13 @@ namespace XBoxISOReader {
 				// rows from zero.
 				iso.SetPosition(offset + (((long)(yScroll.Value) + row) * rowWidth));
 
-				byte [] b2 = iso.reader.ReadBytes(rowWidth);
+				byte [] rowBytes = iso.reader.ReadBytes(rowWidth);
 				// A short read at the end of the stream is zero-padded so the loops below can
 				// always index rowWidth bytes.
-				if (b2.Length < rowWidth) {
+				if (rowBytes.Length < rowWidth) {
 					byte [] full = new byte[rowWidth];
-					Array.Copy(b2, full, b2.Length);
-					b2 = full;
+					Array.Copy(rowBytes, full, rowBytes.Length);
+					rowBytes = full;
 				}
 
 
@@ -149,39 +149,39 @@ namespace XBoxISOReader {
 				s += ((row + (long)yScroll.Value) * rowWidth).ToString("X8");
 				s += " ";
 
-				int a = -1;
+				int grayFrom = -1;
 
 				long currentPos = (((long)(yScroll.Value) + row) * rowWidth);
-				// a = 8 splits right after the eight-digit address, so a row that starts at or
+				// grayFrom = 8 splits right after the eight-digit address, so a row that starts at or
 				// past size shows its whole byte and text part in gray.
-				if (currentPos >= size && a == -1) {
-					a = 8;
+				if (currentPos >= size && grayFrom == -1) {
+					grayFrom = 8;
 				}
 
-				string xx = "";
+				string rowText = "";
 
 				for (int j = 0; j < rowWidth; j++) {
-					s += " " + b2[j].ToString("x2");
+					s += " " + rowBytes[j].ToString("x2");
 					if (j == 7) {
 						s += " ";
 					}
 					// Records the length of s once the last byte before size has been appended, unless
 					// it ends the row; from that point on the row is drawn gray.
-					if (currentPos + 1 >= size && j + 1 < rowWidth && a == -1) {
-						a = s.Length;
+					if (currentPos + 1 >= size && j + 1 < rowWidth && grayFrom == -1) {
+						grayFrom = s.Length;
 					}
 
 					currentPos++;
 				}
 				s += "  ";
-				xx = new string(ae.GetChars(b2));
+				rowText = new string(ae.GetChars(rowBytes));
 
-				for (int y = 0; y < xx.Length; y++) {
-					s += this.fixupChar(xx[y]);
+				for (int y = 0; y < rowText.Length; y++) {
+					s += this.fixupChar(rowText[y]);
 				}
-				if (a != -1) {
-					e.Graphics.DrawString(s.Substring(0, a), Font, Brushes.Black, (float)3, (float)(row * rowHeight));
-					e.Graphics.DrawString(s.Substring(a), Font, Brushes.Gray, e.Graphics.MeasureString(s.Substring(0, a), Font).Width, (float)(row * rowHeight));
+				if (grayFrom != -1) {
+					e.Graphics.DrawString(s.Substring(0, grayFrom), Font, Brushes.Black, (float)3, (float)(row * rowHeight));
+					e.Graphics.DrawString(s.Substring(grayFrom), Font, Brushes.Gray, e.Graphics.MeasureString(s.Substring(0, grayFrom), Font).Width, (float)(row * rowHeight));
 				} else {
 					e.Graphics.DrawString(s, Font, Brushes.Black, (float)3, (float)(row * rowHeight));
 				}
