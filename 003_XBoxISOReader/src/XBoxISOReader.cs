@@ -124,7 +124,7 @@ namespace XBoxISOReader {
 
 		private void picView_Paint(object sender, System.Windows.Forms.PaintEventArgs e) {
 			if (iso == null) {
-				e.Graphics.DrawString("Not Available", Font, Brushes.Red, (float)3, (float)3);
+				e.Graphics.DrawString("Not Available", Font, Brushes.Red, 3, 3);
 				return;
 			}
 			System.Text.ASCIIEncoding ae = new ASCIIEncoding();
@@ -180,10 +180,10 @@ namespace XBoxISOReader {
 					s += this.fixupChar(rowText[y]);
 				}
 				if (grayFrom != -1) {
-					e.Graphics.DrawString(s.Substring(0, grayFrom), Font, Brushes.Black, (float)3, (float)(row * rowHeight));
-					e.Graphics.DrawString(s.Substring(grayFrom), Font, Brushes.Gray, e.Graphics.MeasureString(s.Substring(0, grayFrom), Font).Width, (float)(row * rowHeight));
+					e.Graphics.DrawString(s.Substring(0, grayFrom), Font, Brushes.Black, 3, row * rowHeight);
+					e.Graphics.DrawString(s.Substring(grayFrom), Font, Brushes.Gray, e.Graphics.MeasureString(s.Substring(0, grayFrom), Font).Width, row * rowHeight);
 				} else {
-					e.Graphics.DrawString(s, Font, Brushes.Black, (float)3, (float)(row * rowHeight));
+					e.Graphics.DrawString(s, Font, Brushes.Black, 3, row * rowHeight);
 				}
 			}
 		}
