@@ -217,7 +217,7 @@ namespace XBoxISOReader {
 		}
 		public void SeekToSector(uint num) {
 			if (isOpen)
-				stream.Seek((long)num * sectorSize, 0);
+				stream.Seek((long)num * sectorSize, SeekOrigin.Begin);
 		}
 		public long GetPosition() {
 			if (isOpen)
