@@ -520,8 +520,7 @@ namespace XBoxISOReader
 				// The selected folder's own item gives its path, empty folder or not. A cancelled
 				// dialog throws here, so null means "nothing chosen".
 				Shell32.FolderItem result = ((Shell32.Folder2)selfolder).Self;
-				string foldername = result.Path;
-				folder = foldername;
+				folder = result.Path;
 			}
 			catch {} // we don't care
 			return folder;
