@@ -29,7 +29,7 @@ namespace XBoxISOReader
 		private System.Windows.Forms.Label labelFilesIn;
 		private System.Windows.Forms.StatusBarPanel textPanel;
 		private System.Windows.Forms.ContextMenu contextFile;
-		private System.Windows.Forms.MenuItem contextFileProperties;
+		private System.Windows.Forms.MenuItem menuReplaceFile;
 		private System.Windows.Forms.MenuItem menuItem3;
 		private System.Windows.Forms.SaveFileDialog saveExtractDialog;
 		private System.Windows.Forms.MenuItem menuExtractFile;
@@ -92,7 +92,7 @@ namespace XBoxISOReader
 			this.splitter1 = new System.Windows.Forms.Splitter();
 			this.contextFile = new System.Windows.Forms.ContextMenu();
 			this.menuExtractFile = new System.Windows.Forms.MenuItem();
-			this.contextFileProperties = new System.Windows.Forms.MenuItem();
+			this.menuReplaceFile = new System.Windows.Forms.MenuItem();
 			this.labelFilesIn = new System.Windows.Forms.Label();
 			this.saveExtractDialog = new System.Windows.Forms.SaveFileDialog();
 			this.infoPanel = new System.Windows.Forms.StatusBarPanel();
@@ -257,7 +257,7 @@ namespace XBoxISOReader
 			// 
 			this.contextFile.MenuItems.AddRange(new System.Windows.Forms.MenuItem[] {
 																						this.menuExtractFile,
-																						this.contextFileProperties});
+																						this.menuReplaceFile});
 			this.contextFile.Popup += new System.EventHandler(this.contextFile_Popup);
 			// 
 			// menuExtractFile
@@ -266,11 +266,11 @@ namespace XBoxISOReader
 			this.menuExtractFile.Text = "&Extract to file...";
 			this.menuExtractFile.Click += new System.EventHandler(this.menuExtractFile_Click);
 			// 
-			// contextFileProperties
+			// menuReplaceFile
 			// 
-			this.contextFileProperties.Enabled = false;
-			this.contextFileProperties.Index = 1;
-			this.contextFileProperties.Text = "&Replace with file...";
+			this.menuReplaceFile.Enabled = false;
+			this.menuReplaceFile.Index = 1;
+			this.menuReplaceFile.Text = "&Replace with file...";
 			// 
 			// labelFilesIn
 			// 
