@@ -3,18 +3,18 @@ Imports System.Net
 Module main
     Public executable, currVer, availVer As String
     Public Function getPath(ByVal fName As String) As String
-        Dim slashPos, bSlashPos As Long
+        Dim slashPos, fwdSlashPos As Long
         slashPos = InStrRev(fName, "\", -1, CompareMethod.Binary)
-        bSlashPos = InStrRev(fName, "/", -1, CompareMethod.Binary)
-        If bSlashPos > slashPos Then slashPos = bSlashPos
+        fwdSlashPos = InStrRev(fName, "/", -1, CompareMethod.Binary)
+        If fwdSlashPos > slashPos Then slashPos = fwdSlashPos
         Return fName.Substring(0, slashPos)
     End Function
 
     Public Function getName(ByVal fName As String) As String
-        Dim slashPos, bSlashPos As Long
+        Dim slashPos, fwdSlashPos As Long
         slashPos = InStrRev(fName, "\", -1, CompareMethod.Binary)
-        bSlashPos = InStrRev(fName, "/", -1, CompareMethod.Binary)
-        If bSlashPos > slashPos Then slashPos = bSlashPos
+        fwdSlashPos = InStrRev(fName, "/", -1, CompareMethod.Binary)
+        If fwdSlashPos > slashPos Then slashPos = fwdSlashPos
         Return Mid(fName, slashPos + 1)
     End Function
     Public Function getAvailVer()
