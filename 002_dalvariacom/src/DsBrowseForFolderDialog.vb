@@ -188,15 +188,15 @@ Public Class DsBrowseForFolderDialog
             mBrowseInfo.lpfn = AddressOf HookProc
 
             ' Show the Dialog
-            Dim n As IntPtr = SHBrowseForFolder(mBrowseInfo)
+            Dim pidl As IntPtr = SHBrowseForFolder(mBrowseInfo)
 
             ' A zero item-list pointer means the user cancelled, leaving the result at Cancel.
-            If n <> IntPtr.Zero Then
+            If pidl <> IntPtr.Zero Then
                 ' Get the folder name
                 sDirectory = New String(Chr(0), m_iMAX_PATH)
                 ' The path is written into the preallocated 260-character buffer. Only a return
                 ' value of exactly 1 counts as success.
-                Dim nResult As Integer = SHGetPathFromIDList(n, sDirectory)
+                Dim nResult As Integer = SHGetPathFromIDList(pidl, sDirectory)
                 If nResult <> 1 Then
                     sDirectory = Nothing
                 Else
