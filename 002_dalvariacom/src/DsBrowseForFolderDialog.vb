@@ -80,8 +80,7 @@ Public Class DsBrowseForFolderDialog
     Private m_eDialogResult As DialogResult = DialogResult.Cancel
     Private m_sDialogTitle As String = Nothing
     Private m_sDialogCaption As String = Nothing
-    Private ReadOnly m_ptrZero As IntPtr = New IntPtr( _
-        0) 'Pre-initialized null pointer used in message loop
+    Private ReadOnly m_ptrZero As IntPtr = IntPtr.Zero 'Pre-initialized null pointer used in message loop
     Private Const m_iMAX_PATH As Integer = 260
 
     ' 
@@ -211,7 +210,7 @@ Public Class DsBrowseForFolderDialog
 
                 ' Freed only after the path has been read from it, and only when the pointer was
                 ' nonzero.
-                CoTaskMemFree(n)
+                CoTaskMemFree(pidl)
             End If
 
         Catch exp As Exception
